@@ -46,36 +46,12 @@ Public Class Service1Stub
         Return 0
     End Function
 
-    Public Function pass1(Id As String) As Integer Implements IService1.pass1
+    Public Function IntegerLookup(Id As String) As Integer Implements IService1.pass1, IService1.pass2, IService1.pass3, IService1.pass4, IService1.pass7, IService1.pass8
         Return 0
     End Function
 
-    Public Function pass2(Id As String) As Integer Implements IService1.pass2
-        Return 0
-    End Function
-
-    Public Function pass3(Id As String) As Integer Implements IService1.pass3
-        Return 0
-    End Function
-
-    Public Function pass4(Id As String) As Integer Implements IService1.pass4
-        Return 0
-    End Function
-
-    Public Function pass5(Id As String) As String Implements IService1.pass5
-        Return "pass5 refused: Id " & Id
-    End Function
-
-    Public Function pass6(Id As String) As String Implements IService1.pass6
-        Return "pass6 refused: Id " & Id
-    End Function
-
-    Public Function pass7(Id As String) As Integer Implements IService1.pass7
-        Return 0
-    End Function
-
-    Public Function pass8(Id As String) As Integer Implements IService1.pass8
-        Return 0
+    Public Function StringLookup(Id As String) As String Implements IService1.pass5, IService1.pass6
+        Return "lookup refused: Id " & Id
     End Function
 
     Public Function pass9(key As String, username As String, password As String) As String Implements IService1.pass9
