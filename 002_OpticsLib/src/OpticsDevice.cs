@@ -271,10 +271,13 @@ namespace OpticsLib
                         // Bytes land at their own map address, not at index 0. For example, IntAdd
                         // 0x10 with BytesToRead 4 fills indexes 0x10 to 0x13.
                         SPITXdataToBBoard[IntAdd] = BytestoSend[0];
-                        // The checked cast throws OverflowException once IntAdd would pass 255, so
-                        // IntAdd + BytesToRead must not exceed 256. For example, IntAdd 250 with
-                        // BytesToRead 10 throws after the sixth byte, and no buffer is returned.
-                        IntAdd = checked((byte)(IntAdd + 1));
+                        // The checked cast throws OverflowException once IntAdd would pass 255 with bytes
+                        // still to read, so IntAdd + BytesToRead must not exceed 256. For example, IntAdd 250
+                        // with BytesToRead 10 throws after the sixth byte, and no buffer is returned.
+                        if (Cnt + 1 < BytesToRead)
+                        {
+                            IntAdd = checked((byte)(IntAdd + 1));
+                        }
                         Cnt = (byte)(Cnt + 1);
                         System.Threading.Thread.Sleep(15);
                     }
@@ -349,7 +352,10 @@ namespace OpticsLib
                         while (USB_I2C.BytesToRead < 1) ;
                         USB_I2C.Read(BytestoSend, 0, 1);
                         SPITXdataToBBoard[IntAdd] = BytestoSend[0];
-                        IntAdd = checked((byte)(IntAdd + 1));
+                        if (Cnt + 1 < BytesToRead)
+                        {
+                            IntAdd = checked((byte)(IntAdd + 1));
+                        }
                         Cnt = (byte)(Cnt + 1);
                         System.Threading.Thread.Sleep(6);
                     }
@@ -414,7 +420,10 @@ namespace OpticsLib
                         while (USB_I2C.BytesToRead < 1);
                         USB_I2C.Read(BytestoSend, 0, 1);
                         SPITXdataToBBoard[IntAdd] = BytestoSend[0];
-                        IntAdd = checked((byte)(IntAdd + 1));
+                        if (Cnt + 1 < BytesToRead)
+                        {
+                            IntAdd = checked((byte)(IntAdd + 1));
+                        }
                         Cnt = (byte)(Cnt + 1);
                         System.Threading.Thread.Sleep(6);
                     }

@@ -99,9 +99,18 @@ namespace OpticsLib
         }
 
         [Fact]
-        public void A_partial_read_past_address_255_throws()
+        public void A_partial_read_may_end_at_address_255_but_not_pass_it()
         {
-            Within(() => Assert.Throws<OverflowException>(() => Open().AccessDevice(0, 0, 0, 0, 250, 0, 10)));
+            Within(() =>
+            {
+                var device = Open();
+                device.AccessDevice(0, 1, 0, 0, 0xff, 0x66, 0);
+                device.AccessDevice(2, 1, 0, 0, 0xff, 0x77, 0);
+                Assert.Equal(0x66, device.AccessDevice(0, 0, 0, 0, 0x80, 0, 0x80)[0xff]);
+                Assert.Equal(1, device.AccessDevice(1, 0, 0, 0, 0x80, 0, 0x80)[256]);
+                Assert.Equal(0x77, device.AccessDevice(2, 0, 0, 0, 0x80, 0, 0x80)[0xff]);
+                Assert.Throws<OverflowException>(() => device.AccessDevice(0, 0, 0, 0, 250, 0, 10));
+            });
         }
 
         [Fact]
